@@ -21,6 +21,7 @@ Partial Public Class FormMain
     Private CurrentUpdateState As UpdateState = UpdateState.NotInUpdateMode
     Private GPSList As New ZedGraph.PointPairList()
     Private ConnectCount As Integer = 0
+    Private StartupMessageCount As Integer = 0
 
     Private VDLConv As New VDL
     Private VesselList As New VesselCollection
