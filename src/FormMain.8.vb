@@ -687,6 +687,7 @@ Partial Public Class FormMain
         Else
             'End of file reached
             FileDisconnect()
+            FileReadMode = False
             ' Stopping the timer here ends the playback loop.
             TimerFileRead.Enabled = False
         End If
