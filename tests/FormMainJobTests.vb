@@ -107,12 +107,12 @@ Public Class FormMainJobTests
                   End Sub)
             Play(h, "vessels", 100, RMC, VDMType1, "!AIVDM,2,1,1,B,53P7Db@2;=`0l48?400pu9@PE8r1=@5800000016?0N:<7<BNEDkmE20CD53,0*7B",
                  "!AIVDM,2,2,1,B,kP000000000,2*1D", VDMType18, "!AIVDM,1,1,,A,H3P7HTQ<D6098DE`D0000000000,2*2F",
-                 "!AIVDM,1,1,,A,H3P7HTTTCBDijklj234k00104224,0*52")
+                 "!AIVDM,1,1,,A,H3P7HTTTHIJijklj234k00104224,0*5C")
             Dim rows = Function() h.Get(Function() w.ListViewDblBufferOther.Items.Cast(Of ListViewItem).Select(
                 Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))).ToArray)
-            Assert.True(h.WaitFor(Function() rows().Length = 2 AndAlso rows()(1).EndsWith("SRT1234")))
+            Assert.True(h.WaitFor(Function() rows().Length = 2 AndAlso rows()(1).EndsWith("XYZ1234")))
             Assert.Equal({"235001001|NORTHERN STAR|MABC1|12.3|45|50°48.6000N|001°04.8000W|0.97|A|",
-                          "235002002|SEA BREEZE|2BCD3|5.5|270|50°47.1000N|001°07.8000W|1.45|B|SRT1234"}, rows())
+                          "235002002|SEA BREEZE|2BCD3|5.5|270|50°47.1000N|001°07.8000W|1.45|B|XYZ1234"}, rows())
             ' Clicking SOG sorts by its value ascending, a second click descending, and the order
             ' holds over the next refreshes.
             Dim clickSOG = Sub() h.CallMethod(w.ListViewDblBufferOther, "OnColumnClick", New ColumnClickEventArgs(3))

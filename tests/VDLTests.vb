@@ -126,15 +126,15 @@ Public Class VDLTests
 
     <Fact>
     Public Sub Type24_PartsAAndB()
-        ' Part A: MMSI 503123456, name "WAVE DANCER". Part B: vendor "SRTABCD", call sign "VJN45@@".
+        ' Part A: MMSI 503123456, name "WAVE DANCER". Part B: vendor "XYZABCD", call sign "VJN45@@".
         Dim a As VDL.VDLMsg24 = conv.ParseMessage24(Bits("!AIVDM,1,1,,A,H7Ol>01L5HF0@4p<E8000000000,2*75"))
         Assert.Equal(0, a.ThisMessagePart)
         Assert.Equal("503123456", a.PartA.MMSI)
         Assert.Equal("WAVE DANCER", a.PartA.Name)
-        Dim b As VDL.VDLMsg24 = conv.ParseMessage24(Bits("!AIVDM,1,1,,A,H7Ol>04UCBD1234F:>lm00000000,0*17"))
+        Dim b As VDL.VDLMsg24 = conv.ParseMessage24(Bits("!AIVDM,1,1,,A,H7Ol>04UHIJ1234F:>lm00000000,0*19"))
         Assert.Equal(1, b.ThisMessagePart)
         Assert.Equal("503123456", b.PartB.MMSI)
-        Assert.Equal("SRTABCD", b.PartB.VendorID)
+        Assert.Equal("XYZABCD", b.PartB.VendorID)
         Assert.Equal("VJN45", b.PartB.CallSign)
     End Sub
 
