@@ -2,7 +2,7 @@ Imports Bin.Conversion
 
 ''' <summary>
 ''' The bit conversions that the SER setting (ButtonUpdateBaud_Click) and the SER and LED reply
-''' parsers rest on, and the kept beep setting.
+''' parsers rest on.
 ''' </summary>
 Public Class BinConversionTests
 
@@ -25,19 +25,6 @@ Public Class BinConversionTests
         Assert.Equal("1001", IntToBin(9, 4))
         Assert.Equal("0000", IntToBin(0, 4))
         Assert.Equal("010", IntToBin(-1 + 3, 3))
-    End Sub
-
-    <Fact>
-    Public Sub BeepOnTxEnabledIsKeptAcrossANewSettingsInstance()
-        Dim Before As Boolean = proAIS.My.Settings.BeepOnTxEnabled
-        Try
-            proAIS.My.Settings.BeepOnTxEnabled = Not Before
-            proAIS.My.Settings.Save()
-            Assert.Equal(Not Before, New proAIS.My.MySettings().BeepOnTxEnabled)
-        Finally
-            proAIS.My.Settings.BeepOnTxEnabled = Before
-            proAIS.My.Settings.Save()
-        End Try
     End Sub
 
 End Class

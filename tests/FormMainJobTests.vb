@@ -16,7 +16,7 @@ Public Class FormMainJobTests
     ''' Opens the lines as a log file through the menu and its dialog. Blank lines after them keep
     ''' the playback going (10 a second) while the test looks, since its end resets every tab.
     ''' </summary>
-    Private Shared Sub Play(ByVal h As FormHarness, ByVal name As String, ByVal blanks As Integer, ByVal ParamArray lines() As String)
+    Friend Shared Sub Play(ByVal h As FormHarness, ByVal name As String, ByVal blanks As Integer, ByVal ParamArray lines() As String)
         Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "proAIS-" & name & ".txt")
         IO.File.WriteAllLines(path, lines.Concat(Enumerable.Repeat("", blanks)))
         h.Run(Sub() h.Window.OpenFileDialogUpdate.FileName = path)
@@ -156,8 +156,8 @@ Public Class FormMainJobTests
             Assert.True(h.WaitFor(Function() Not w.LabelPlayBackMode.Visible))
             Assert.Equal({"Disconnected", "Disconnect", ""}, h.Get(Function() New String() {w.ConnectionStatusLabel.Text, w.ButtonDisconnect.Text,
                 w.MaskedTextBoxName.Text}))
-            Assert.Equal({False, True, True}, h.Get(Function() New Boolean() {w.TabControl.Enabled, w.ButtonConnect.Enabled,
-                w.OpenLogFileToolStripMenuItem.Enabled}))
+            Assert.Equal({False, True, True, False}, h.Get(Function() New Boolean() {w.TabControl.Enabled, w.ButtonConnect.Enabled,
+                w.OpenLogFileToolStripMenuItem.Enabled, CBool(h.Field("FileReadMode"))}))
         End Using
     End Sub
 
@@ -173,6 +173,42 @@ Public Class FormMainJobTests
             Assert.True(h.Get(Function() about.Visible))
             h.Run(AddressOf about.Close)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub PauseHoldsConsoleLinesBackAndPlayShowsThem()
+        Using h As New FormHarness
+            Dim w = h.Window
+            Play(h, "pause", 100, {RMC}.Concat(Enumerable.Repeat("", 40)).Concat({VDMType1, OwnTx}).ToArray)
+            Assert.True(h.WaitFor(Function() w.TabControl.Enabled))
+            h.Run(Sub()
+                      w.TabControl.SelectedTab = w.SerialTab
+                      w.ButtonPause.PerformClick()
+                      w.TextBoxConsole.Clear()
+                  End Sub)
+            Assert.True(h.WaitFor(Function() CType(h.Field("SerialTextBuffer"), ArrayList).Contains(OwnTx)))
+            Assert.Equal("", h.Get(Function() w.TextBoxConsole.Text))
+            h.Run(AddressOf w.ButtonPause.PerformClick)
+            ' Single-part own-ship sentences are indented.
+            Assert.Contains(VDMType1 & vbCrLf & "    " & OwnTx & vbCrLf, h.Get(Function() w.TextBoxConsole.Text))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BeepChoiceIsShownAtStartAndKept()
+        Dim before As Boolean = proAIS.My.Settings.BeepOnTxEnabled
+        Try
+            Using h As New FormHarness
+                Dim w = h.Window
+                Assert.Equal(before, h.Get(Function() w.BeepOnAISTransmissionToolStripMenuItem.Checked))
+                h.Run(AddressOf w.BeepOnAISTransmissionToolStripMenuItem.PerformClick)
+                ' Saved at once: a new settings instance reads the choice back.
+                Assert.Equal(Not before, New proAIS.My.MySettings().BeepOnTxEnabled)
+            End Using
+        Finally
+            proAIS.My.Settings.BeepOnTxEnabled = before
+            proAIS.My.Settings.Save()
+        End Try
     End Sub
 
 End Class

@@ -1,5 +1,6 @@
 Imports System.Linq
 Imports System.Reflection
+Imports System.Threading
 
 ''' <summary>
 ''' The jobs that talk to the unit, through the real serial path: the stand-in unit answers on
@@ -224,6 +225,56 @@ Public Class FormMainLiveTests
                   End Sub)
             Reenter(h, w.CommandsTab)
             Assert.True(h.WaitFor(Function() w.ComboBoxRS232Baud.Text = "9600" AndAlso w.ComboBoxRS422Baud.Text = "19200"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SerialLogRecordsTheLinesAndPlaysBack()
+        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "proAIS-serial-log.txt")
+        IO.File.Delete(path)
+        Using h As New FormHarness
+            Dim w = h.Window
+            Connect(h)
+            h.Run(Sub()
+                      w.TabControl.SelectedTab = w.SerialTab
+                      w.SaveFileDialogSerial.FileName = path
+                  End Sub)
+            ClickLater(h, w.ButtonStartLogSerial)
+            h.OtherWindow("Save")
+            Assert.True(h.WaitFor(Function() w.ButtonStopLogSerial.Enabled))
+            Assert.True(h.WaitFor(Function() w.TextBoxConsole.Text.Contains("$GPRMC"), 15000))
+            h.Run(AddressOf w.ButtonStopLogSerial.PerformClick)
+            Dim lines = IO.File.ReadAllLines(path)
+            Assert.StartsWith("proAIS Log started ", lines.First)
+            Assert.StartsWith("proAIS Log stopped ", lines.Last)
+            Assert.Contains(lines, Function(l) l.StartsWith("$GPRMC,"))
+            ' The log plays back through File > Open log file.
+            h.Run(AddressOf w.ButtonDisconnect.PerformClick)
+            h.Run(Sub() w.TextBoxConsole.Clear())
+            FormMainJobTests.Play(h, "replay", 50, lines)
+            Assert.True(h.WaitFor(Function() w.TextBoxConsole.Text.Contains("$GPRMC,") AndAlso w.TabControl.Enabled))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExitStopsTheTimersAndClosesTheLog()
+        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "proAIS-exit-log.txt")
+        IO.File.Delete(path)
+        Using h As New FormHarness
+            Dim w = h.Window
+            Connect(h)
+            h.Run(Sub()
+                      w.TabControl.SelectedTab = w.SerialTab
+                      w.SaveFileDialogSerial.FileName = path
+                  End Sub)
+            ClickLater(h, w.ButtonStartLogSerial)
+            h.OtherWindow("Save")
+            Assert.True(h.WaitFor(Function() w.ButtonStopLogSerial.Enabled))
+            w.BeginInvoke(New Action(AddressOf w.ExitToolStripMenuItem.PerformClick))
+            Assert.True(SpinWait.SpinUntil(Function() w.IsDisposed, 10000))
+            Assert.False(w.TimerVesselsUpdate.Enabled Or w.TimerAgeVessels.Enabled Or w.TimerDiagnostics.Enabled)
+            ' The log file is closed: it can be opened for writing again.
+            IO.File.Open(path, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None).Close()
         End Using
     End Sub
 
