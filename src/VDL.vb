@@ -148,12 +148,7 @@ Public Class VDL
         Dim msg As New VDLMsg8
         msg.MMSI = GetMMSI(bits)
         Dim data As String = bits.Substring(56, bits.Length - FillBits - 56)
-        Dim sb As New System.Text.StringBuilder
-        For i As Integer = 0 To data.Length - 1 Step 4
-            Dim nibble As String = data.Substring(i, Math.Min(4, data.Length - i)).PadRight(4, "0"c)
-            sb.Append(Convert.ToInt32(nibble, 2).ToString("X"))
-        Next
-        msg.Data = sb.ToString
+        msg.Data = Bin.Conversion.BinToHex(data.PadRight((data.Length + 3) \ 4 * 4, "0"c))
         Return msg
     End Function
 

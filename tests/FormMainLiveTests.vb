@@ -228,20 +228,27 @@ Public Class FormMainLiveTests
         End Using
     End Sub
 
+    ''' <summary>Connects, then starts the serial log into a new temporary file through its dialog.</summary>
+    Private Shared Function StartLog(ByVal h As FormHarness, ByVal name As String) As String
+        Dim w = h.Window
+        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), name)
+        IO.File.Delete(path)
+        Connect(h)
+        h.Run(Sub()
+                  w.TabControl.SelectedTab = w.SerialTab
+                  w.SaveFileDialogSerial.FileName = path
+              End Sub)
+        ClickLater(h, w.ButtonStartLogSerial)
+        h.OtherWindow("Save")
+        Assert.True(h.WaitFor(Function() w.ButtonStopLogSerial.Enabled))
+        Return path
+    End Function
+
     <Fact>
     Public Sub SerialLogRecordsTheLinesAndPlaysBack()
-        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "proAIS-serial-log.txt")
-        IO.File.Delete(path)
         Using h As New FormHarness
             Dim w = h.Window
-            Connect(h)
-            h.Run(Sub()
-                      w.TabControl.SelectedTab = w.SerialTab
-                      w.SaveFileDialogSerial.FileName = path
-                  End Sub)
-            ClickLater(h, w.ButtonStartLogSerial)
-            h.OtherWindow("Save")
-            Assert.True(h.WaitFor(Function() w.ButtonStopLogSerial.Enabled))
+            Dim path = StartLog(h, "proAIS-serial-log.txt")
             Assert.True(h.WaitFor(Function() w.TextBoxConsole.Text.Contains("$GPRMC"), 15000))
             h.Run(AddressOf w.ButtonStopLogSerial.PerformClick)
             Dim lines = IO.File.ReadAllLines(path)
@@ -258,18 +265,9 @@ Public Class FormMainLiveTests
 
     <Fact>
     Public Sub ExitStopsTheTimersAndClosesTheLog()
-        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "proAIS-exit-log.txt")
-        IO.File.Delete(path)
         Using h As New FormHarness
             Dim w = h.Window
-            Connect(h)
-            h.Run(Sub()
-                      w.TabControl.SelectedTab = w.SerialTab
-                      w.SaveFileDialogSerial.FileName = path
-                  End Sub)
-            ClickLater(h, w.ButtonStartLogSerial)
-            h.OtherWindow("Save")
-            Assert.True(h.WaitFor(Function() w.ButtonStopLogSerial.Enabled))
+            Dim path = StartLog(h, "proAIS-exit-log.txt")
             w.BeginInvoke(New Action(AddressOf w.ExitToolStripMenuItem.PerformClick))
             Assert.True(SpinWait.SpinUntil(Function() w.IsDisposed, 10000))
             Assert.False(w.TimerVesselsUpdate.Enabled Or w.TimerAgeVessels.Enabled Or w.TimerDiagnostics.Enabled)
