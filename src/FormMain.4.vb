@@ -118,6 +118,9 @@ Partial Public Class FormMain
 
     Private Sub FormMain_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
+        ' Under Mono the close validates every child control; an MMSI box without nine digits must not keep the program open.
+        e.Cancel = False
+
         ' Close the port before stopping timers and logs. DoEvents and the 250 ms sleep give
         ' queued UI messages a chance to run after the port closes.
         If SerialPort1.IsOpen Then
