@@ -198,6 +198,7 @@ Partial Public Class FormMain
 
 
         TimerFileRead.Enabled = False
+        TimerStartup.Enabled = False
 
 
         ' Reached only when FileReadMode is set, through ButtonDisconnect_Click.

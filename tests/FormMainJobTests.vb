@@ -162,6 +162,28 @@ Public Class FormMainJobTests
     End Sub
 
     <Fact>
+    Public Sub ShortPlaybackEndsWithoutLookingForAUnit()
+        Using h As New FormHarness
+            Dim w = h.Window
+            ' Ends within a second, before the first tick of the wait for the unit's MMSI.
+            Play(h, "short", 0, "proAIS Log started 15/12/2026 12:00:00", "", RMC & vbCr, RMC & vbCr, RMC & vbCr, RMC & vbCr, RMC & vbCr,
+                 "", "proAIS Log stopped 15/12/2026 12:00:01")
+            Assert.True(h.WaitFor(Function() Not w.LabelPlayBackMode.Visible))
+            Threading.Thread.Sleep(8000)
+            Assert.Equal({"Disconnected"}, h.Get(Function() (From f In Application.OpenForms.Cast(Of Form)() Where f.Visible
+                                                             Select If(f Is w, w.ConnectionStatusLabel.Text, f.Text)).ToArray))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExitWithoutAUnitEndsTheProgram()
+        Using h As New FormHarness
+            h.Window.BeginInvoke(New Action(AddressOf h.Window.ExitToolStripMenuItem.PerformClick))
+            Assert.True(Threading.SpinWait.SpinUntil(Function() h.Window.IsDisposed, 10000))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AboutShowsTitleVersionAndCopyright()
         Using h As New FormHarness
             h.Run(Sub() h.Window.AboutToolStripMenuItem.PerformClick())
