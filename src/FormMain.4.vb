@@ -143,6 +143,10 @@ Partial Public Class FormMain
         TimerAgeVessels.Enabled = False
         TimerDiagnostics.Enabled = False
         TimerSRM.Enabled = False
+        TimerStartup.Enabled = False
+        TimerConnectionTimeout.Enabled = False
+        TimerGPSLock.Enabled = False
+        TimerSWUpdate.Enabled = False
 
         ' Both closes share one Try. If the first throws, log_sr is left open.
         Try

@@ -121,6 +121,7 @@ Partial Public Class FormMain
         ToolStripProgressBarConnection.Style = ProgressBarStyle.Marquee
         ' Runs until ParseNMEAString sees a valid sentence, or gives up in
         ' TimerConnectionTimeout_Elapsed.
+        ConnectCount = 0
         TimerConnectionTimeout.Enabled = True
         OpenLogFileToolStripMenuItem.Enabled = False
 
@@ -173,6 +174,7 @@ Partial Public Class FormMain
 
         ToolStripProgressBarConnection.Visible = False
         TimerConnectionTimeout.Enabled = False
+        TimerStartup.Enabled = False
 
         ConnectionStatusLabel.Text = "Disconnected"
         Me.Text = "proAIS"
@@ -763,6 +765,7 @@ Partial Public Class FormMain
             Me.HasConnected = True
             TimerConnectionTimeout.Enabled = False
             ConnectCount = 0
+            StartupMessageCount = 0
 
             TimerStartup.Enabled = True
 

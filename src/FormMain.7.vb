@@ -212,8 +212,8 @@ Partial Public Class FormMain
                 i = OpenFileDialogUpdate.FileName.LastIndexOf("\")
                 HexFileName = OpenFileDialogUpdate.FileName.Substring(i + 1)
                 ' Only the second line and the last line are checked for the ":" record prefix.
-                ' Other lines are sent unchecked.
-                If UpdateHex(1).StartsWith(":") And UpdateHex(UpdateHex.Length - 1).StartsWith(":") Then
+                ' Other lines are sent unchecked; a file of fewer than two lines is invalid.
+                If UpdateHex.Length > 1 AndAlso UpdateHex(1).StartsWith(":") AndAlso UpdateHex(UpdateHex.Length - 1).StartsWith(":") Then
                     LabelUpdateMsg.Text = "Ready to start update using " & HexFileName
                     ButtonStartUpdate.Enabled = True
                 Else
@@ -538,7 +538,7 @@ Partial Public Class FormMain
                 ' "36" is used when no type is selected.
                 CurrentSD.VesselType = "36"
             End If
-            CurrentSD.VesselType.PadLeft(3, "0")
+            CurrentSD.VesselType = CurrentSD.VesselType.PadLeft(3, "0")
             SDString = ComposeNMEAVSD(CurrentSD)
 
             SendCommand("$PSRT,012,,,(--QuaRk--)*4B")

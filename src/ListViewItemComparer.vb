@@ -34,8 +34,7 @@ Class ListViewItemComparer
             Case 1, 2, 5, 6, 8
                 ' As the field contains a string, compare the two strings.
                 CompareResult = String.Compare(TempX, TempY)
-            ' If either value fails CDbl, CompareResult stays at -1 before any descending
-            ' reversal, so such rows never compare as equal.
+            ' A blank or non-numeric value sorts before any number, and two of them compare as text.
             Case Else
                 ' As the field contains a double, compare the two doubles. Note that
                 ' doubles are returned in a string as 45.1234567 so they can be converted
@@ -53,8 +52,14 @@ Class ListViewItemComparer
                         CompareResult = 0
                     End If
                 Catch ex As Exception
-                    'Just in case we have a null string that cannot be converted to double,
-                    'so just simply ignore it
+                    'Just in case we have a null string that cannot be converted to double
+                    If IsNumeric(TempX) Then
+                        CompareResult = 1
+                    ElseIf IsNumeric(TempY) Then
+                        CompareResult = -1
+                    Else
+                        CompareResult = String.Compare(TempX, TempY)
+                    End If
                 End Try
 
         End Select

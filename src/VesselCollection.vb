@@ -16,6 +16,10 @@ Public Class VesselCollection
             Return CType(Me.List(index), Vessel)
         End Get
         Set(ByVal Value As Vessel)
+            ' An MMSI that another slot holds would leave two vessels under one key.
+            If Me.GetIndex(Value.MMSI) <> -1 And Me.GetIndex(Value.MMSI) <> index Then Throw New ArgumentException("MMSI " & Value.MMSI & " is already in the list")
+            ' The replaced vessel's MMSI goes with it.
+            Me.MMSIHashTable.Remove(Me.Item(index).MMSI)
             Me.List(index) = Value
             ' Removing first stops Add throwing when the new vessel's MMSI is already a key.
             Me.MMSIHashTable.Remove(Value.MMSI)
@@ -50,10 +54,9 @@ Public Class VesselCollection
     End Sub
 
     Public Sub Add(ByVal newVessel As Vessel)
-        Me.List.Add(newVessel)
-        ' Hashtable.Add throws on a duplicate or Nothing MMSI, after the list already holds the
-        ' vessel.
+        ' Hashtable.Add throws on a duplicate or Nothing MMSI, before the list takes the vessel.
         Me.MMSIHashTable.Add(newVessel.MMSI, newVessel)
+        Me.List.Add(newVessel)
     End Sub
 
     Public Sub Remove(ByVal remVessel As Vessel)

@@ -122,6 +122,40 @@ Public Class FormMainJobTests
             Assert.StartsWith("235001001", rows()(0))
             Threading.Thread.Sleep(500)
             Assert.StartsWith("235001001", rows()(0))
+            ' The vendor column is text, blank for class A: blank sorts first, and last on the second click.
+            Dim clickVendor = Sub() h.CallMethod(w.ListViewDblBufferOther, "OnColumnClick", New ColumnClickEventArgs(9))
+            clickVendor()
+            Threading.Thread.Sleep(500)
+            Assert.StartsWith("235001001", rows()(0))
+            clickVendor()
+            Threading.Thread.Sleep(500)
+            Assert.StartsWith("235002002", rows()(0))
+            Dim sorter = h.Get(Function() w.ListViewDblBufferOther.ListViewItemSorter)
+            Dim items = h.Get(Function() w.ListViewDblBufferOther.Items.Cast(Of ListViewItem).ToArray)
+            Assert.Equal({-1, 1}, {sorter.Compare(items(0), items(1)), sorter.Compare(items(1), items(0))})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UpdateFileOfOneLineIsReportedInvalid()
+        Using h As New FormHarness
+            Dim w = h.Window
+            Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "proAIS-one-line.hex")
+            IO.File.WriteAllLines(path, {":00000001FF"})
+            h.Run(Sub() w.OpenFileDialogUpdate.FileName = path)
+            Dim failure As Exception = Nothing
+            w.BeginInvoke(New Action(Sub()
+                                         Try
+                                             ' The Update tab is hidden at start, so the button is clicked in code.
+                                             h.CallMethod(w.ButtonUpdateFile, "OnClick", EventArgs.Empty)
+                                         Catch ex As Exception
+                                             failure = ex
+                                         End Try
+                                     End Sub))
+            h.OtherWindow("Open")
+            Assert.True(h.WaitFor(Function() w.LabelUpdateMsg.Text.StartsWith("Invalid update file") Or failure IsNot Nothing))
+            Assert.Null(failure)
+            Assert.False(h.Get(Function() w.ButtonStartUpdate.Enabled))
         End Using
     End Sub
 

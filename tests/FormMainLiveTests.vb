@@ -158,7 +158,7 @@ Public Class FormMainLiveTests
                   End Sub)
             ClickLater(h, w.ButtonUpdateStatic)
             Assert.Equal("Static data updated", Dismiss(h))
-            Assert.True(log.WaitFor(Password, "$AISSD,ABC1234,TEST VESSEL,12,8,3,4,1,0*19", Password, "$AIVSD,37,,,,,,,,*61",
+            Assert.True(log.WaitFor(Password, "$AISSD,ABC1234,TEST VESSEL,12,8,3,4,1,0*19", Password, "$AIVSD,037,,,,,,,,*51",
                                     Password, "$PSRT,SRM,01,01,PRINOLOR@@*52"))
             ' The next query shows what the unit now holds.
             h.Run(Sub()
