@@ -516,8 +516,8 @@ Partial Public Class FormMain
     Private Sub ParseGPSString(ByVal GPSSentence() As String)
         'parses GPS strings and updates the GPS Diag tab
 
-        Dim Index1, i, idx, NumSV, NumRecords As Integer
-        Dim x1, y1, y2 As Double
+        Dim NumGSVMessages, i, idx, GSVMessageNumber, NumRecords As Integer
+        Dim x1, y1, z1 As Double
 
         'check sentence type
         Select Case GPSSentence(0)
@@ -588,13 +588,13 @@ Partial Public Class FormMain
             Case "$GPGSV"
                 'Satellites in view for G type satellites
                 ' Update the GPS diag - satellites in view and Signal levels
-                Index1 = Val(GPSSentence(1))
+                NumGSVMessages = Val(GPSSentence(1))
 
                 'message number
-                NumSV = Val(GPSSentence(2))
+                GSVMessageNumber = Val(GPSSentence(2))
 
                 'On first visit 
-                If NumSV = 1 Then
+                If GSVMessageNumber = 1 Then
                     'reset to "no data"
                     For i = 0 To 16
                         CurrentGSVData(i).SVcno = 0
@@ -612,10 +612,10 @@ Partial Public Class FormMain
                 'if final message ... need to calc number of final records.
                 'could be from 0 ti 3
 
-                If NumSV = Index1 Then
+                If GSVMessageNumber = NumGSVMessages Then
 
                     'this is the final message - calculate number of records
-                    idx = Index1 * 4
+                    idx = NumGSVMessages * 4
 
                     ' Only the last message can be short. For example, 10 in view over 3 messages
                     ' gives 3 * 4 - 10 = 2 spare slots, so 4 - 2 = 2 records. An exact multiple of
@@ -636,14 +636,14 @@ Partial Public Class FormMain
 
                     'Store 4 entries of satellite data for the first message
                     ' 2nd message goes to 5-8 etc
-                    CurrentGSVData((NumSV - 1) * 4 + i).SVid = Val(GPSSentence(4 * (i + 1)))
-                    CurrentGSVData((NumSV - 1) * 4 + i).SVcno = Val(GPSSentence(4 * (i + 1) + 3))
+                    CurrentGSVData((GSVMessageNumber - 1) * 4 + i).SVid = Val(GPSSentence(4 * (i + 1)))
+                    CurrentGSVData((GSVMessageNumber - 1) * 4 + i).SVcno = Val(GPSSentence(4 * (i + 1) + 3))
 
                 Next
 
 
                 'Only update the bar chart once, when the last sentence of the GSV cycle is arrived
-                If NumSV = Index1 Then
+                If GSVMessageNumber = NumGSVMessages Then
 
                     'build  the sat list
                     'reset list to empty each time
@@ -663,12 +663,12 @@ Partial Public Class FormMain
                         ' green and 0 draws blue, matching the 0 to 1 gradient range set in
                         ' GPSChartInit.
                         If Array.IndexOf(CurrentGSAData, CurrentGSVData(x - 1).SVid) <> -1 Then
-                            y2 = 1
+                            z1 = 1
                         Else
-                            y2 = 0
+                            z1 = 0
                         End If
 
-                        GPSList.Add(x1, y1, y2)
+                        GPSList.Add(x1, y1, z1)
                     Next
 
                     ZedGraphControlGPS.Invalidate()

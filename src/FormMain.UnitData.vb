@@ -484,19 +484,19 @@ Partial Public Class FormMain
     Private Sub TimerDiagnostics_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles TimerDiagnostics.Elapsed
         ' The static counter persists across ticks: LED is queried every tick, while ADC and TXS
         ' are queried every second tick.
-        Static local_loop_var As Integer = 0
+        Static DiagnosticsTick As Integer = 0
         If SerialPort1.IsOpen Then
             Try
                 SendCommand("$DUAIQ,LED*29")
-                local_loop_var += 1
-                If local_loop_var = 2 Then
+                DiagnosticsTick += 1
+                If DiagnosticsTick = 2 Then
                     SendCommand("$DUAIQ,ADC*22")
                     ' Rev is 0 until an SWF reply has been parsed, so TXS is only queried once a
                     ' revision of 6 or more has been reported.
                     If (CurrentVersionInfo.AISSWVerRev >= 6) Then
                         SendCommand("$DUAIQ,TXS*3B")
                     End If
-                    local_loop_var = 0
+                    DiagnosticsTick = 0
                 End If
 
             Catch ex As Exception

@@ -263,7 +263,7 @@ Partial Public Class FormMain
     ''' Sort() runs with the comparer left by the previous click. The new column's ordering takes
     ''' effect when ListViewItemSorter is assigned afterwards.
     ''' </summary>
-    Private Sub ListViewDblBuffer1_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles ListViewDblBufferOther.ColumnClick
+    Private Sub ListViewDblBufferOther_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles ListViewDblBufferOther.ColumnClick
         ' Static keeps the last column across calls. -1 matches no column, so the first click
         ' always sorts ascending.
         Static LastColumnClicked As Integer = -1 'Initial column is 0 so set to -1
