@@ -12,55 +12,55 @@ Partial Public Class FormMain
 
     Sub InitAlarms()
         'Initialize the alarms states
-        AlarmNum(0) = 0
+        AlarmNum(0) = AlarmID.AlarmIDAIS
         AlarmName(0) = "General AIS fault"
         AlarmState(0) = False
 
-        AlarmNum(1) = 1
+        AlarmNum(1) = AlarmID.AlarmIDTX
         AlarmName(1) = "Transmitter fault"
         AlarmState(1) = False
 
-        AlarmNum(2) = 3
+        AlarmNum(2) = AlarmID.AlarmIDRX1
         AlarmName(2) = "Receiver 1 fault"
         AlarmState(2) = False
 
-        AlarmNum(3) = 4
+        AlarmNum(3) = AlarmID.AlarmIDRX2
         AlarmName(3) = "Receiver 2 fault"
         AlarmState(3) = False
 
-        AlarmNum(4) = 26
+        AlarmNum(4) = AlarmID.AlarmIDSensor
         AlarmName(4) = "Position sensor fault"
         AlarmState(4) = False
 
-        AlarmNum(5) = 29
+        AlarmNum(5) = AlarmID.AlarmIDSOG
         AlarmName(5) = "SOG data fault"
         AlarmState(5) = False
 
-        AlarmNum(6) = 30
+        AlarmNum(6) = AlarmID.AlarmIDCOG
         AlarmName(6) = "COG data fault"
         AlarmState(6) = False
 
-        AlarmNum(7) = 67
+        AlarmNum(7) = AlarmID.AlarmIDNoiseA
         AlarmName(7) = "Channel A Noise fault"
         AlarmState(7) = False
 
-        AlarmNum(8) = 68
+        AlarmNum(8) = AlarmID.AlarmIDNoiseB
         AlarmName(8) = "Channel B Noise fault"
         AlarmState(8) = False
 
-        AlarmNum(9) = 57
+        AlarmNum(9) = AlarmID.AlarmID12V
         AlarmName(9) = "12V Power supply fault"
         AlarmState(9) = False
 
-        AlarmNum(10) = 58
+        AlarmNum(10) = AlarmID.AlarmID6V
         AlarmName(10) = "6V Power supply fault"
         AlarmState(10) = False
 
-        AlarmNum(11) = 76
+        AlarmNum(11) = AlarmID.AlarmID3V3
         AlarmName(11) = "3V3 Power supply fault"
         AlarmState(11) = False
 
-        AlarmNum(12) = 2
+        AlarmNum(12) = AlarmID.AlarmIDVSWR
         AlarmName(12) = "VHF Antenna VSWR fault"
         AlarmState(12) = False
     End Sub

@@ -526,7 +526,7 @@ Partial Public Class FormMain
     End Sub
 
     Public Sub UpdateTxStatusDisplay(ByVal StatusCode As Integer)
-        If StatusCode = 0 Then
+        If StatusCode = TxDisableState.TxEnabled Then
             LabelTxStatus.Text = "Enabled"
             LabelTxStatusReason.Text = ""
             PictureTxStatusLED.Image = My.Resources.LED_green
@@ -535,19 +535,19 @@ Partial Public Class FormMain
             PictureTxStatusLED.Image = My.Resources.LED_red
             LabelTxStatus.Text = "Disabled"
             Select Case StatusCode
-                Case 1
+                Case TxDisableState.WaitFirstTx
                     LabelTxStatusReason.Text = "Waiting for first transmission or GPS fix"
-                Case 4
+                Case TxDisableState.SecSwichDisable
                     LabelTxStatusReason.Text = "Disabled by external switch"
-                Case 8
+                Case TxDisableState.PriSwitchDisable
                     LabelTxStatusReason.Text = "Disabled by external switch or NMEA command"
-                Case 11
+                Case TxDisableState.MMSIDisableB
                     LabelTxStatusReason.Text = "Disabled as no MMSI programmed"
-                Case 20
+                Case TxDisableState.AlarmDisable
                     LabelTxStatusReason.Text = "Disabled due to active Alarm condition "
-                Case 40
+                Case TxDisableState.TestDisable
                     LabelTxStatusReason.Text = "Disabled as unit in test mode"
-                Case 80
+                Case TxDisableState.BSModeDisable
                     LabelTxStatusReason.Text = "Disabled as unit configured for RX only operation"
             End Select
         End If
