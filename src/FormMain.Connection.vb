@@ -741,7 +741,6 @@ Partial Public Class FormMain
 
     Private Sub ParseNMEAString(ByVal IncomingSentence As String)
         'parses data received on serial port
-        Dim ValidChkSum As String
 
 
         If IncomingSentence Is Nothing Then Exit Sub
@@ -753,9 +752,7 @@ Partial Public Class FormMain
             Exit Sub
         End If
         'test checksum and bail out if invalid
-        ValidChkSum = IsNMEAChkSumValid(IncomingSentence)
-        ' CBool needs the text "True" or "False" here; any other text throws.
-        If Not CBool(ValidChkSum) Then
+        If Not IsNMEAChkSumValid(IncomingSentence) Then
 
             Exit Sub
         End If

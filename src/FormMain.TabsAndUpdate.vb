@@ -494,8 +494,7 @@ Partial Public Class FormMain
                     'new MMSI to be programmed
                     DialogMMSI.LabelMMSIWarn.Text = "Is the MMSI " & MaskedTextBoxMMSI.Text & " correct?"
                     If DialogMMSI.ShowDialog() = Windows.Forms.DialogResult.OK Then
-                        Dim MMSIString As String = ""
-                        MMSIString = ComposeNMEAMMSI(MaskedTextBoxMMSI.Text)
+                        Dim MMSIString As String = ComposeNMEAMMSI(MaskedTextBoxMMSI.Text)
                         ' Each configuration sentence below is sent directly after this $PSRT,012
                         ' sentence. Keep the two together when adding or reordering sentences.
                         SendCommand("$PSRT,012,,,(--QuaRk--)*4B")
@@ -519,7 +518,6 @@ Partial Public Class FormMain
             CurrentSD.DimensionB = Val(MaskedTextBoxDimB.Text)
             CurrentSD.DimensionC = Val(MaskedTextBoxDimC.Text)
             CurrentSD.DimensionD = Val(MaskedTextBoxDimD.Text)
-            SDString = ""
             SDString = ComposeNMEAAISSD(CurrentSD)
 
             SendCommand("$PSRT,012,,,(--QuaRk--)*4B")

@@ -35,12 +35,10 @@ Partial Public Class FormMain
                 v1.AISClass = "A"
                 ' Reports whose MMSI comes back as Nothing are discarded.
                 If v1.MMSI IsNot Nothing Then
-                    Dim key As String = CStr(v1.MMSI)
-                    Dim EmptyVessel As New Vessel
+                    Dim key As String = v1.MMSI
                     ' An MMSI not yet in the list is detected through IsEmpty on the returned
                     ' entry.
-                    EmptyVessel = VesselList.Item(key)
-                    If EmptyVessel.IsEmpty Then
+                    If VesselList.Item(key).IsEmpty Then
                         'New vessel to add to the list
                         If CurrentGPSFixData.Fixed Then
                             ' Without a GPS fix no distance is calculated for this entry.
@@ -72,13 +70,11 @@ Partial Public Class FormMain
                 myvdm4 = VDLConv.ParseMessage4(VDLConv.VDLStringToBin(VDLSentence))
                 ' Base stations and aids to navigation get course and speed of 0, since none is
                 ' taken from these messages.
-                Dim v4 = New Vessel(myvdm4.MMSI, CDbl(0), CDbl(0), CStr(myvdm4.Lat), CStr(myvdm4.Lon))
+                Dim v4 = New Vessel(myvdm4.MMSI, 0, 0, CStr(myvdm4.Lat), CStr(myvdm4.Lon))
                 v4.AISClass = "Base"
                 If v4.MMSI IsNot Nothing Then
-                    Dim key As String = CStr(v4.MMSI)
-                    Dim TempVessel As New Vessel
-                    TempVessel = VesselList.Item(key)
-                    If TempVessel.IsEmpty Then
+                    Dim key As String = v4.MMSI
+                    If VesselList.Item(key).IsEmpty Then
                         'New base station to add to the list
                         If CurrentGPSFixData.Fixed Then
                             v4.CalcMyDistance(CurrentGPSFixData.DecimalLat, CurrentGPSFixData.DecimalLong)
@@ -101,12 +97,10 @@ Partial Public Class FormMain
             Case 5
                 'Static and voyage data report
                 myvdm5 = VDLConv.ParseMessage5(VDLConv.VDLStringToBin(VDLSentence))
-                Dim key As String = CStr(myvdm5.MMSI)
-                Dim TempVessel As New Vessel
-                TempVessel = VesselList.Item(key)
+                Dim key As String = myvdm5.MMSI
                 ' Static data for an MMSI not yet seen is dropped. It is applied only once a
                 ' position report has created the entry.
-                If Not TempVessel.IsEmpty Then
+                If Not VesselList.Item(key).IsEmpty Then
                     'This vessel exists in the vessel list
                     'Update its static data
                     Dim vesselindex As Integer = VesselList.GetIndex(myvdm5.MMSI)
@@ -126,8 +120,8 @@ Partial Public Class FormMain
                 ' the received message.
                 listitem = New ListViewItem(CurrentGPSFixData.UTC)
                 ' Column order is time, MMSI, message kind, content.
-                listsubitems = New ListViewItem.ListViewSubItem() {New ListViewItem.ListViewSubItem(listitem, CStr(myvdm8.MMSI)), New ListViewItem.ListViewSubItem(listitem, "Broadcast Data"), New ListViewItem.ListViewSubItem(listitem, CStr(myvdm8.Data))}
-                listitem.SubItems.AddRange((listsubitems))
+                listsubitems = New ListViewItem.ListViewSubItem() {New ListViewItem.ListViewSubItem(listitem, myvdm8.MMSI), New ListViewItem.ListViewSubItem(listitem, "Broadcast Data"), New ListViewItem.ListViewSubItem(listitem, myvdm8.Data)}
+                listitem.SubItems.AddRange(listsubitems)
                 ListViewDblBufferMsg.Items.Add(listitem)
                 ListViewDblBufferMsg.EnsureVisible(ListViewDblBufferMsg.Items.Count - 1) 'scroll to the most recently added broadcast
             Case 12
@@ -136,8 +130,8 @@ Partial Public Class FormMain
                 Dim listitem As ListViewItem = Nothing
                 Dim listsubitems As ListViewItem.ListViewSubItem() = Nothing
                 listitem = New ListViewItem(CurrentGPSFixData.UTC)
-                listsubitems = New ListViewItem.ListViewSubItem() {New ListViewItem.ListViewSubItem(listitem, CStr(myvdm12.MMSI)), New ListViewItem.ListViewSubItem(listitem, "Addressed SRM"), New ListViewItem.ListViewSubItem(listitem, CStr(myvdm12.SRMText))}
-                listitem.SubItems.AddRange((listsubitems))
+                listsubitems = New ListViewItem.ListViewSubItem() {New ListViewItem.ListViewSubItem(listitem, myvdm12.MMSI), New ListViewItem.ListViewSubItem(listitem, "Addressed SRM"), New ListViewItem.ListViewSubItem(listitem, myvdm12.SRMText)}
+                listitem.SubItems.AddRange(listsubitems)
                 ListViewDblBufferMsg.Items.Add(listitem)
             Case 14
                 'Means message is a broadcast, so add it to the broadcast message list
@@ -146,8 +140,8 @@ Partial Public Class FormMain
                 Dim listsubitems As ListViewItem.ListViewSubItem() = Nothing
                 listitem = New ListViewItem(CurrentGPSFixData.UTC)
                 listitem.ForeColor = Color.Red 'change the text colour to make the SRMs stand out better
-                listsubitems = New ListViewItem.ListViewSubItem() {New ListViewItem.ListViewSubItem(listitem, CStr(myvdm14.MMSI)), New ListViewItem.ListViewSubItem(listitem, "Broadcast SRM"), New ListViewItem.ListViewSubItem(listitem, CStr(myvdm14.SRMText))}
-                listitem.SubItems.AddRange((listsubitems))
+                listsubitems = New ListViewItem.ListViewSubItem() {New ListViewItem.ListViewSubItem(listitem, myvdm14.MMSI), New ListViewItem.ListViewSubItem(listitem, "Broadcast SRM"), New ListViewItem.ListViewSubItem(listitem, myvdm14.SRMText)}
+                listitem.SubItems.AddRange(listsubitems)
                 ListViewDblBufferMsg.Items.Add(listitem)
                 ListViewDblBufferMsg.EnsureVisible(ListViewDblBufferMsg.Items.Count - 1) 'scroll to the most recently added broadcast
             Case 18
@@ -157,10 +151,8 @@ Partial Public Class FormMain
                 Dim v18 = New Vessel(myvdm18.MMSI, myvdm18.COG, myvdm18.SOG, CStr(myvdm18.Lat), CStr(myvdm18.Lon))
                 v18.AISClass = "B"
                 If v18.MMSI IsNot Nothing Then
-                    Dim key As String = CStr(v18.MMSI)
-                    Dim oldVessel As New Vessel
-                    oldVessel = VesselList.Item(key)
-                    If oldVessel.IsEmpty Then
+                    Dim key As String = v18.MMSI
+                    If VesselList.Item(key).IsEmpty Then
                         'New vessel to add to the list
                         If CurrentGPSFixData.Fixed Then
                             v18.CalcMyDistance(CurrentGPSFixData.DecimalLat, CurrentGPSFixData.DecimalLong)
@@ -190,16 +182,14 @@ Partial Public Class FormMain
             Case 21
                 'Aid to Nav report
                 myvdm21 = VDLConv.ParseMessage21(VDLConv.VDLStringToBin(VDLSentence))
-                Dim v21 = New Vessel(myvdm21.MMSI, CDbl(0), CDbl(0), CStr(myvdm21.Lat), CStr(myvdm21.Lon))
+                Dim v21 = New Vessel(myvdm21.MMSI, 0, 0, CStr(myvdm21.Lat), CStr(myvdm21.Lon))
                 ' The aid's name comes with every type 21 report, so it is taken from the message
                 ' rather than from the old entry.
                 v21.Name = myvdm21.Name
                 v21.AISClass = "AtoN"
                 If v21.MMSI IsNot Nothing Then
-                    Dim key As String = CStr(v21.MMSI)
-                    Dim Aton21 As New Vessel
-                    Aton21 = VesselList.Item(key)
-                    If Aton21.IsEmpty Then
+                    Dim key As String = v21.MMSI
+                    If VesselList.Item(key).IsEmpty Then
                         'New aid to navigation to add to the list
                         If CurrentGPSFixData.Fixed Then
                             v21.CalcMyDistance(CurrentGPSFixData.DecimalLat, CurrentGPSFixData.DecimalLong)
@@ -221,15 +211,13 @@ Partial Public Class FormMain
             Case 24
                 'Static Data report
                 myvdm24 = VDLConv.ParseMessage24(VDLConv.VDLStringToBin(VDLSentence))
-                Dim key As String = Nothing
+                Dim key As String
                 ' Type 24 arrives as two separate parts. Each part updates only its own fields, so
                 ' they can arrive in either order. Neither part creates an entry.
                 Select Case myvdm24.ThisMessagePart
                     Case 0 'Part A
-                        key = CStr(myvdm24.PartA.MMSI)
-                        Dim TempPartAVessel As New Vessel
-                        TempPartAVessel = VesselList.Item(key)
-                        If TempPartAVessel.IsEmpty Then
+                        key = myvdm24.PartA.MMSI
+                        If VesselList.Item(key).IsEmpty Then
                             'Vessel not yet in VesselList, so nothing to update at this stage
                         Else
                             'Type 24 Part A received and corresponding vessel already exists in VesselList, so name of vessel can be updated
@@ -241,10 +229,8 @@ Partial Public Class FormMain
                             ListMutex.ReleaseMutex()
                         End If
                     Case 1 'Part B
-                        key = CStr(myvdm24.PartB.MMSI) 'Part B contains the vessel MMSI, so use it as the key for the vessel
-                        Dim TempPartBVessel As New Vessel
-                        TempPartBVessel = VesselList.Item(key)
-                        If Not TempPartBVessel.IsEmpty Then
+                        key = myvdm24.PartB.MMSI 'Part B contains the vessel MMSI, so use it as the key for the vessel
+                        If Not VesselList.Item(key).IsEmpty Then
                             'Type 24 Part B received and corresponding vessel already exists in VesselList, so call sign and vendor can be updated
                             Dim vesselindex As Integer = VesselList.GetIndex(myvdm24.PartB.MMSI)
                             Dim UpdateVessel As Vessel = VesselList.Item(vesselindex)
@@ -297,12 +283,9 @@ Partial Public Class FormMain
     Private Sub TimerVesselsUpdate_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles TimerVesselsUpdate.Elapsed
         'This timer event fires periodically to get the current vessel info
         'and update it on the screen
-        Dim TempVesselList As New VesselCollection
-        TempVesselList = VesselList
         'Remember the top visible item on the listview before we clear and draw it again
-        Dim TopItem As New ListViewItem
         ' TopItem is Nothing when the view is empty, and that case is checked after the refill.
-        TopItem = ListViewDblBufferOther.TopItem
+        Dim TopItem As ListViewItem = ListViewDblBufferOther.TopItem
         ' BeginUpdate and EndUpdate keep the clear and the refill from repainting once per item.
         ListViewDblBufferOther.BeginUpdate()
         ListViewDblBufferOther.Items.Clear()
@@ -310,18 +293,18 @@ Partial Public Class FormMain
         ' ListMutex is held for the whole loop so the message handler and the ageing timer cannot
         ' change VesselList while it is being enumerated.
         ListMutex.WaitOne()
-        For Each tempVessel As Vessel In TempVesselList
+        For Each tempVessel As Vessel In VesselList
             If tempVessel.Display Then
                 'Create the top item and labels
                 Dim listitem As ListViewItem = Nothing
                 Dim listsubitems As ListViewItem.ListViewSubItem() = Nothing
                 listitem = New ListViewItem(tempVessel.MMSI)
-                listsubitems = New ListViewItem.ListViewSubItem() {New ListViewItem.ListViewSubItem(listitem, CStr(tempVessel.Name)), New ListViewItem.ListViewSubItem(listitem, CStr(tempVessel.CallSign)), New ListViewItem.ListViewSubItem(listitem, CStr(tempVessel.SOG)), New ListViewItem.ListViewSubItem(listitem, CStr(tempVessel.COG)), New ListViewItem.ListViewSubItem(listitem, CStr(tempVessel.LatDegrees)), New ListViewItem.ListViewSubItem(listitem, CStr(tempVessel.LonDegrees)), New ListViewItem.ListViewSubItem(listitem, CStr(tempVessel.Distance)), New ListViewItem.ListViewSubItem(listitem, CStr(tempVessel.AISClass)), New ListViewItem.ListViewSubItem(listitem, CStr(tempVessel.VendorID))}
+                listsubitems = New ListViewItem.ListViewSubItem() {New ListViewItem.ListViewSubItem(listitem, tempVessel.Name), New ListViewItem.ListViewSubItem(listitem, tempVessel.CallSign), New ListViewItem.ListViewSubItem(listitem, CStr(tempVessel.SOG)), New ListViewItem.ListViewSubItem(listitem, CStr(tempVessel.COG)), New ListViewItem.ListViewSubItem(listitem, tempVessel.LatDegrees), New ListViewItem.ListViewSubItem(listitem, tempVessel.LonDegrees), New ListViewItem.ListViewSubItem(listitem, CStr(tempVessel.Distance)), New ListViewItem.ListViewSubItem(listitem, tempVessel.AISClass), New ListViewItem.ListViewSubItem(listitem, tempVessel.VendorID)}
                 ' Items.Find matches on Name, so this is what lets the old top item's MMSI find
                 ' its new row.
                 listitem.Name = tempVessel.MMSI 'To allow the vessel to be found in the list later
                 If tempVessel.AISClass = "B" Then listitem.ForeColor = Color.Blue 'Make Class B text blue
-                listitem.SubItems.AddRange((listsubitems))
+                listitem.SubItems.AddRange(listsubitems)
                 ' Column order here must match the indexes ListViewItemComparer compares as text
                 ' (1, 2, 5, 6, 8).
                 ListViewDblBufferOther.Items.Add(listitem)
